@@ -107,6 +107,9 @@ Public NotInheritable Class LicenceRequest
     End Function
 End Class
 
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053")>  _
+Public Delegate Sub GeneratateLicenceCompletedEventHandler(ByVal sender As Object, ByVal e As GeneratateLicenceCompletedEventArgs)
+
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053"),  _
  System.Diagnostics.DebuggerStepThroughAttribute(),  _
  System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -114,6 +117,11 @@ Public NotInheritable Class GeneratateLicenceCompletedEventArgs
     Inherits System.ComponentModel.AsyncCompletedEventArgs
     
     Private results() As Object
+    
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
     
     Public ReadOnly Property Result() As String
         Get
