@@ -7,16 +7,16 @@ Public Class FeedbackFormTests
     Private ReadOnly standIns As Net.HttpListener = Global.StandIns.StandIns.Start(record)
 
     ''' <summary>
-    ''' Shows the form as a dialog whose Submit a timer clicks; a second timer closes the topmost
-    ''' visible form each tick, records its caption, and clicks Cancel when that form is the dialog.
+    ''' Shows the form as a dialog whose Submit a timer clicks; from then on a second timer closes the
+    ''' topmost visible form each tick, records its caption, and clicks Cancel when that form is the dialog.
     ''' </summary>
     Private Shared Function Submit(ByVal form As FeedbackForm, ByVal captions As List(Of String), ByVal openAfterSubmit As List(Of Boolean)) As DialogResult
         Using clicker As New Timer With {.Interval = 200}, closer As New Timer With {.Interval = 300}
             AddHandler clicker.Tick, Sub()
                                          clicker.Stop()
+                                         closer.Start()
                                          form.ButtonSubmi.PerformClick()
                                          openAfterSubmit.Add(form.Visible AndAlso form.DialogResult = DialogResult.None)
-                                         closer.Start()
                                      End Sub
             AddHandler closer.Tick, Sub()
                                         Dim topmost As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Visible)
@@ -28,7 +28,6 @@ Public Class FeedbackFormTests
                                         End If
                                     End Sub
             clicker.Start()
-            closer.Start()
             Return form.ShowDialog()
         End Using
     End Function
