@@ -17,9 +17,11 @@ Partial Public NotInheritable Class FeedbackForm
             If Not String.IsNullOrEmpty(TextBoxMessage.Text) Then
                 feedbackClient.SendFeedback(AppGlobals.GetApplication().Info.ProductName, AppGlobals.GetApplication().Info.Version.ToString(3), TextBoxEmail.Text, TextBoxName.Text, TextBoxMessage.Text)
             End If
+            feedbackClient.Close()
             Visible = False
             MessageBox.Show(StringTable.GetString156(), StringTable.GetString157(), MessageBoxButtons.OK)
         Catch ex As Exception
+            feedbackClient.Abort()
             MessageBox.Show(StringTable.GetString158(), StringTable.GetString159(), MessageBoxButtons.OK)
             ' ButtonSubmi has DialogResult OK, so clearing it here keeps the dialog open after a
             ' failed send.

@@ -37,7 +37,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             If IO.File.Exists(filename) AndAlso Not IO.File.Exists(filePath) Then
                 If Not IO.Directory.Exists(IO.Path.GetDirectoryName(filePath)) Then
                     Dim directorySecurity As New System.Security.AccessControl.DirectorySecurity
-                    directorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(StringTable.GetString106(), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow))
+                    directorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(StringTable.GetString106(), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
                     ' The access rule applies only because the folder is newly created here.
                     IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(filePath), directorySecurity)
                 End If
@@ -103,8 +103,12 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
                 CMDEXEC.Parameters.AddWithValue(params(i), params(i + 1))
             Next
         End If
-        CMDEXEC.ExecuteNonQuery()
-        If ConnectionWasNothing Then Me.Reload()
+        Try
+            CMDEXEC.ExecuteNonQuery()
+        Finally
+            ' A failed statement still releases the connection that this call opened.
+            If ConnectionWasNothing Then Me.Reload()
+        End Try
     End Sub
 
     ''' <summary>
@@ -123,14 +127,18 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
                 CMD.Parameters.AddWithValue(params(i), params(i + 1))
             Next
         End If
-        CMD.ExecuteNonQuery()
-        ' This follow-up query runs on the same connection and transaction before any Reload, so
-        ' it sees the state left by the first statement.
-        CMD = New SQLiteCommand(StringTable.GetString115(), connection, transaction)
-        Dim result As Object = CMD.ExecuteScalar
-        If CloseConnection Then
-            Me.Reload()
-        End If
+        Dim result As Object
+        Try
+            CMD.ExecuteNonQuery()
+            ' This follow-up query runs on the same connection and transaction before any Reload, so
+            ' it sees the state left by the first statement.
+            CMD = New SQLiteCommand(StringTable.GetString115(), connection, transaction)
+            result = CMD.ExecuteScalar
+        Finally
+            If CloseConnection Then
+                Me.Reload()
+            End If
+        End Try
         ' Returns -1 when the follow-up query yields no row or NULL.
         If Not result Is Nothing And Not result Is DBNull.Value Then
             Return CInt(result)
@@ -207,6 +215,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             ' Only the first column is read. A NULL there makes CInt throw.
             Answer.Add(CInt(reader(0)))
         End While
+        reader.Close()
 
         If Close Then Me.Reload()
 
@@ -224,7 +233,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         If IO.Directory.Exists(dirr) = False Then
             Dim directorySecurity As New System.Security.AccessControl.DirectorySecurity
             With directorySecurity
-                .AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(StringTable.GetString106(), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow))
+                .AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(StringTable.GetString106(), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
             End With
             Dim path = IO.Path.GetDirectoryName(filePath)
             IO.Directory.CreateDirectory(path, directorySecurity)
@@ -262,6 +271,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
                 ReturnAL.Add(ReadTable.Item(i))
             Next
         End While
+        ReadTable.Close()
         If DoClose Then
             Me.Reload()
         End If

@@ -10,7 +10,7 @@ Public Class SqliteDatabaseTests
     End Function
 
     <Fact>
-    Public Sub ANewPathGetsTheTablesAndTheVersionAndAReopenedFileKeepsWhatItHeld()
+    Public Sub ANewPathGetsTheTablesAndTheVersionAndAReopenedFileKeepsWhatItHeldAndWhatFollowsAFailure()
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
         Dim file As String = Path.Combine(folder, "repository.db")
         Try
@@ -21,6 +21,10 @@ Public Class SqliteDatabaseTests
             unused = New SqliteDatabase(file)
             Assert.Equal("kept", Query(file, "SELECT Name FROM Assemblies"))
             Assert.Equal(1L, Query(file, "SELECT COUNT(*) FROM SchemaInfo"))
+            Dim execute As Reflection.MethodInfo = GetType(SqliteDatabase).GetMethod("Execute", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.Throws(Of Reflection.TargetInvocationException)(Function() execute.Invoke(unused, {"INSERT INTO Assemblies (Name) VALUES (NULL)", New String() {}}))
+            execute.Invoke(unused, {"INSERT INTO Assemblies (Name) VALUES (@name)", New String() {"@name", "after a failure"}})
+            Assert.Equal(2L, Query(file, "SELECT COUNT(*) FROM Assemblies"))
         Finally
             Directory.Delete(folder, True)
         End Try
