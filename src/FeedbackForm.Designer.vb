@@ -22,7 +22,7 @@ Partial Class FeedbackForm
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.ButtonSubmi = New System.Windows.Forms.Button()
+        Me.ButtonSubmit = New System.Windows.Forms.Button()
         Me.ButtonCancel = New System.Windows.Forms.Button()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         Me.TextBoxName = New System.Windows.Forms.TextBox()
@@ -35,16 +35,16 @@ Partial Class FeedbackForm
         Me.GroupBox3.SuspendLayout()
         Me.SuspendLayout()
         '
-        'ButtonSubmi
+        'ButtonSubmit
         '
-        Me.ButtonSubmi.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ButtonSubmi.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.ButtonSubmi.Location = New System.Drawing.Point(398, 296)
-        Me.ButtonSubmi.Name = "ButtonSubmi"
-        Me.ButtonSubmi.Size = New System.Drawing.Size(75, 23)
-        Me.ButtonSubmi.TabIndex = 3
-        Me.ButtonSubmi.Text = "Submit"
-        Me.ButtonSubmi.UseVisualStyleBackColor = True
+        Me.ButtonSubmit.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonSubmit.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ButtonSubmit.Location = New System.Drawing.Point(398, 296)
+        Me.ButtonSubmit.Name = "ButtonSubmit"
+        Me.ButtonSubmit.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonSubmit.TabIndex = 3
+        Me.ButtonSubmit.Text = "Submit"
+        Me.ButtonSubmit.UseVisualStyleBackColor = True
         '
         'ButtonCancel
         '
@@ -143,7 +143,7 @@ Partial Class FeedbackForm
         Me.Controls.Add(Me.GroupBox3)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.ButtonCancel)
-        Me.Controls.Add(Me.ButtonSubmi)
+        Me.Controls.Add(Me.ButtonSubmit)
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.MinimumSize = New System.Drawing.Size(300, 300)
@@ -159,7 +159,7 @@ Partial Class FeedbackForm
         Me.GroupBox3.PerformLayout()
         Me.ResumeLayout(False)
     End Sub
-    Friend WithEvents ButtonSubmi As System.Windows.Forms.Button
+    Friend WithEvents ButtonSubmit As System.Windows.Forms.Button
     Friend WithEvents ButtonCancel As System.Windows.Forms.Button
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents TextBoxName As System.Windows.Forms.TextBox

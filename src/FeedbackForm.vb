@@ -9,7 +9,7 @@ Partial Public NotInheritable Class FeedbackForm
 
 #Region "Methods"
 
-    Private Sub ButtonSubmitDoClick(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonSubmi.Click
+    Private Sub ButtonSubmitDoClick(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonSubmit.Click
 
         Dim feedbackClient As New FeedbackClient
         Try
@@ -23,7 +23,7 @@ Partial Public NotInheritable Class FeedbackForm
         Catch ex As Exception
             feedbackClient.Abort()
             MessageBox.Show(StringTable.GetString158(), StringTable.GetString159(), MessageBoxButtons.OK)
-            ' ButtonSubmi has DialogResult OK, so clearing it here keeps the dialog open after a
+            ' ButtonSubmit has DialogResult OK, so clearing it here keeps the dialog open after a
             ' failed send.
             DialogResult = Windows.Forms.DialogResult.None
         End Try

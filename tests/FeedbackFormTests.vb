@@ -15,7 +15,7 @@ Public Class FeedbackFormTests
             AddHandler clicker.Tick, Sub()
                                          clicker.Stop()
                                          closer.Start()
-                                         form.ButtonSubmi.PerformClick()
+                                         form.ButtonSubmit.PerformClick()
                                          openAfterSubmit.Add(form.Visible AndAlso form.DialogResult = DialogResult.None)
                                      End Sub
             AddHandler closer.Tick, Sub()
