@@ -15,7 +15,7 @@ Public MustInherit Class AssemblyRepository
     Protected MustOverride Function ExecuteNonQuery(ByVal query As String, ByVal ParamArray params() As String) As Integer
     Protected MustOverride Function QueryInt(ByVal query As String, ByVal ParamArray params() As String) As Integer
     Protected MustOverride Function QueryString(ByVal query As String, ByVal ParamArray params() As String) As String
-    Protected MustOverride Function __ncbe5cfdf7c2118a9c3d78ef1(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
+    Protected MustOverride Function QueryIntList(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
     Protected MustOverride Function QueryRows(ByVal query As String, ByVal count As Integer, ByVal ParamArray params() As String) As ArrayList
 
     ''' <summary>

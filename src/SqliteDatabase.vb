@@ -197,7 +197,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' </summary>
     ''' <param name="query">Komenda</param>
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
-    Protected Overrides Function __ncbe5cfdf7c2118a9c3d78ef1(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
+    Protected Overrides Function QueryIntList(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
         Dim Close As Boolean = connection Is Nothing
         Me.Flush()
         Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
