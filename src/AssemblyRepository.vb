@@ -9,8 +9,8 @@ Public MustInherit Class AssemblyRepository
     Public Sub New()
     End Sub
 
-    Public MustOverride Sub Flush()
-    Public MustOverride Sub Reload()
+    Public MustOverride Sub BeginTransaction()
+    Public MustOverride Sub EndTransaction()
     Protected MustOverride Sub Execute(ByVal query As String, ByVal ParamArray params() As String)
     Protected MustOverride Function ExecuteNonQuery(ByVal query As String, ByVal ParamArray params() As String) As Integer
     Protected MustOverride Function QueryInt(ByVal query As String, ByVal ParamArray params() As String) As Integer

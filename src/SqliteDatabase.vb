@@ -12,8 +12,8 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' </summary>
     Private filePath As String
     ''' <summary>
-    ''' Connection and transaction are set together by Flush and cleared together by Reload; Nothing
-    ''' means no work is open.
+    ''' Connection and transaction are set together by BeginTransaction and cleared together by
+    ''' EndTransaction; Nothing means no work is open.
     ''' </summary>
     Private connection As SQLiteConnection = Nothing
     Private transaction As SQLiteTransaction = Nothing
@@ -56,7 +56,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <summary>
     ''' Rozpoczecie transakcji
     ''' </summary>
-    Public Overrides Sub Flush()
+    Public Overrides Sub BeginTransaction()
         ' Repeated calls reuse the open connection, so nested commands share one transaction.
         If connection Is Nothing Then
             connection = New SQLiteConnection(String.Format(StringTable.GetString107(), filePath))
@@ -68,7 +68,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <summary>
     ''' Zakończenie transakcji połączenie z bazą
     ''' </summary>
-    Public Overrides Sub Reload()
+    Public Overrides Sub EndTransaction()
         ' Commit must come before Close, or the open transaction's work is not kept.
         If transaction IsNot Nothing Then transaction.Commit()
         If connection IsNot Nothing Then
@@ -94,7 +94,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         ' If no connection was open, this call opens and commits its own. Otherwise it joins the
         ' caller's transaction and leaves the commit to the caller.
         Dim ConnectionWasNothing As Boolean = connection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
         Dim CMDEXEC As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
             ' Params are name and value pairs, for example "@id", "5". Every value is bound as a
@@ -107,7 +107,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             CMDEXEC.ExecuteNonQuery()
         Finally
             ' A failed statement still releases the connection that this call opened.
-            If ConnectionWasNothing Then Me.Reload()
+            If ConnectionWasNothing Then Me.EndTransaction()
         End Try
     End Sub
 
@@ -119,7 +119,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     Protected Overrides Function ExecuteNonQuery(ByVal query As String, ByVal ParamArray params() As String) As Integer
         Dim currentConnection As SQLiteConnection = connection
         Dim CloseConnection As Boolean = currentConnection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
         Dim zapytanie As String = query
         Dim CMD As SQLiteCommand = New SQLiteCommand(zapytanie, connection, transaction)
         If params IsNot Nothing Then
@@ -130,13 +130,13 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         Dim result As Object
         Try
             CMD.ExecuteNonQuery()
-            ' This follow-up query runs on the same connection and transaction before any Reload, so
-            ' it sees the state left by the first statement.
+            ' This follow-up query runs on the same connection and transaction before any
+            ' EndTransaction, so it sees the state left by the first statement.
             CMD = New SQLiteCommand(StringTable.GetString115(), connection, transaction)
             result = CMD.ExecuteScalar
         Finally
             If CloseConnection Then
-                Me.Reload()
+                Me.EndTransaction()
             End If
         End Try
         ' Returns -1 when the follow-up query yields no row or NULL.
@@ -153,7 +153,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
     Protected Overrides Function QueryInt(ByVal query As String, ByVal ParamArray params() As String) As Integer
         Dim CloseConnection As Boolean = connection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
         Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
             For i As Integer = 0 To params.Length - 1 Step 2
@@ -162,7 +162,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         End If
         Dim result As Object = CMD.ExecuteScalar
         If CloseConnection Then
-            Me.Reload()
+            Me.EndTransaction()
         End If
         ' No row and NULL both give -1. CInt throws for values outside the Int32 range.
         If result Is Nothing Then Return -1
@@ -177,7 +177,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
     Protected Overrides Function QueryString(ByVal query As String, ByVal ParamArray params() As String) As String
         Dim ConnectionWasNothing As Boolean = connection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
         Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If Not params Is Nothing Then
             For i As Integer = 0 To params.Length - 1 Step 2
@@ -185,7 +185,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             Next
         End If
         Dim Read = CMD.ExecuteScalar
-        If ConnectionWasNothing Then Me.Reload()
+        If ConnectionWasNothing Then Me.EndTransaction()
         ' No row and NULL both give "", the same as an empty text value.
         If Read Is Nothing Then Return ""
         If Read Is DBNull.Value Then Return ""
@@ -199,7 +199,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
     Protected Overrides Function QueryIntList(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
         Dim Close As Boolean = connection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
         Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
             For i As Integer = 0 To params.Length - 1 Step 2
@@ -217,7 +217,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         End While
         reader.Close()
 
-        If Close Then Me.Reload()
+        If Close Then Me.EndTransaction()
 
         Return Answer
     End Function
@@ -229,7 +229,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' </summary>
     Public Overrides Sub CreateTables()
         Dim dirr = IO.Path.GetDirectoryName(filePath)
-        ' SQLite creates the file but not its folder, so the folder must exist before Flush.
+        ' SQLite creates the file but not its folder, so the folder must exist before BeginTransaction.
         If IO.Directory.Exists(dirr) = False Then
             Dim directorySecurity As New System.Security.AccessControl.DirectorySecurity
             With directorySecurity
@@ -239,12 +239,12 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             IO.Directory.CreateDirectory(path, directorySecurity)
         End If
 
-        ' Flush and Reload wrap the base table creation, so it runs in one transaction that is
-        ' committed at the end.
-        Me.Flush()
+        ' BeginTransaction and EndTransaction wrap the base table creation, so it runs in one
+        ' transaction that is committed at the end.
+        Me.BeginTransaction()
         MyBase.CreateTables()
         Dim Version = Me.QueryInt(StringTable.GetString116())
-        Me.Reload()
+        Me.EndTransaction()
     End Sub
 #End Region 'Regions - Procedury
 
@@ -254,7 +254,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
 
         Dim Cmd As SQLiteCommand
         Dim DoClose As Boolean = connection Is Nothing
-        Me.Flush()
+        Me.BeginTransaction()
 
         Cmd = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
@@ -273,7 +273,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         End While
         ReadTable.Close()
         If DoClose Then
-            Me.Reload()
+            Me.EndTransaction()
         End If
         Return ReturnAL
     End Function

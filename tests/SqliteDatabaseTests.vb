@@ -48,8 +48,8 @@ Public Class SqliteDatabaseTests
             Assert.Equal("original", Query(copy, "SELECT Name FROM Assemblies"))
             Query(copy, "UPDATE Assemblies SET Name = 'copy'")
             unused = New SqliteDatabase(original)
-            unused.Flush()
-            unused.Reload()
+            unused.BeginTransaction()
+            unused.EndTransaction()
             Assert.Equal("copy", Query(copy, "SELECT Name FROM Assemblies"))
             Assert.Equal(originalBytes, File.ReadAllBytes(original))
         Finally
