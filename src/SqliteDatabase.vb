@@ -117,11 +117,9 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <param name="query">Komenda</param>
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
     Protected Overrides Function ExecuteNonQuery(ByVal query As String, ByVal ParamArray params() As String) As Integer
-        Dim currentConnection As SQLiteConnection = connection
-        Dim CloseConnection As Boolean = currentConnection Is Nothing
+        Dim CloseConnection As Boolean = connection Is Nothing
         Me.BeginTransaction()
-        Dim zapytanie As String = query
-        Dim CMD As SQLiteCommand = New SQLiteCommand(zapytanie, connection, transaction)
+        Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
             For i As Integer = 0 To params.Length - 1 Step 2
                 CMD.Parameters.AddWithValue(params(i), params(i + 1))
@@ -198,7 +196,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
     ''' <param name="query">Komenda</param>
     ''' <param name="params">Parametry rozdzielone przecinkiem, musi być ich parzysta ilość</param>
     Protected Overrides Function QueryIntList(ByVal query As String, ByVal ParamArray params() As String) As List(Of Integer)
-        Dim Close As Boolean = connection Is Nothing
+        Dim CloseConnection As Boolean = connection Is Nothing
         Me.BeginTransaction()
         Dim CMD As SQLiteCommand = New SQLiteCommand(query, connection, transaction)
         If params IsNot Nothing Then
@@ -217,7 +215,7 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
         End While
         reader.Close()
 
-        If Close Then Me.EndTransaction()
+        If CloseConnection Then Me.EndTransaction()
 
         Return Answer
     End Function
@@ -235,15 +233,14 @@ Public NotInheritable Class SqliteDatabase : Inherits AssemblyRepository
             With directorySecurity
                 .AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(StringTable.GetString106(), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
             End With
-            Dim path = IO.Path.GetDirectoryName(filePath)
-            IO.Directory.CreateDirectory(path, directorySecurity)
+            IO.Directory.CreateDirectory(dirr, directorySecurity)
         End If
 
         ' BeginTransaction and EndTransaction wrap the base table creation, so it runs in one
         ' transaction that is committed at the end.
         Me.BeginTransaction()
         MyBase.CreateTables()
-        Dim Version = Me.QueryInt(StringTable.GetString116())
+        Me.QueryInt(StringTable.GetString116())
         Me.EndTransaction()
     End Sub
 #End Region 'Regions - Procedury
